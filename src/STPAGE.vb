@@ -13,6 +13,8 @@ Public Class STPAGE
     Dim myProcess As Process = Process.GetCurrentProcess
 
     Function rege() As Boolean
+        My.Computer.Registry.SetValue("HKEY_LOCAL_MACHINE\Software\MireDor\easys", "lic", CStr(Date.Today))
+        Return True
     End Function
 
     Public Function autoreg() As Boolean
@@ -22,7 +24,7 @@ Public Class STPAGE
             Dim activstatus As String = "Trail"
             Dim conn As New SqlConnection
 
-            conn.ConnectionString = "Data Source=203.0.113.10,1533\Sql2008;Initial Catalog=intelliActivation;Persist Security Info=True;User ID=activation;Password=<password>"
+            conn.ConnectionString = My.Settings.ActivationConnectionString
 
             Try
 
@@ -535,7 +537,7 @@ Public Class STPAGE
 
             Dim conn As New SqlConnection
 
-            conn.ConnectionString = "Data Source=203.0.113.10,1533\Sql2008;Initial Catalog=intelliActivation;Persist Security Info=True;User ID=activation;Password=<password>"
+            conn.ConnectionString = My.Settings.ActivationConnectionString
 
             Dim myCommand1 As New SqlCommand
 
