@@ -46,8 +46,7 @@ Public MustInherit Class ProgramTest
     Protected ReadOnly ScreenSize As Rectangle = Screen.PrimaryScreen.Bounds
 
     Protected Sub New()
-        Dim log As String
-        For Each log In {"shutdown.log", "activation.log"}
+        For Each log As String In {"shutdown.log", "activation.log"}
             File.WriteAllText(Path.Combine(ProgramFixture.Folder, log), "")
         Next
     End Sub
