@@ -114,6 +114,7 @@ Public Class STPAGE
 
         End If
         rk0.Close()
+        x.Close()
     End Sub
 
     Function countchk()
@@ -548,9 +549,10 @@ Public Class STPAGE
             conn.Open()
 
             updatever = myCommand1.ExecuteScalar
+            conn.Close()
 
 
-            If updatever > App_ver.Text Then
+            If Val(updatever) > Val(App_ver.Text) Then
                 Dim result = MessageBox.Show("A new version of this software is now available.Do you want to download it now ?", "Update Available", MessageBoxButtons.YesNoCancel)
                 If (result = DialogResult.Cancel) Then
                     Return
@@ -558,7 +560,7 @@ Public Class STPAGE
                     Return
                 ElseIf (result = DialogResult.Yes) Then
 
-                    Process.Start("http://miredor.com/EasyShutdownPro/easyshutdownupdate.exe")
+                    Process.Start("https://miredor.com/EasyShutdownPro/easyshutdownupdate.exe")
 
                 End If
             Else

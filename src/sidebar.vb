@@ -29,6 +29,8 @@ Public Class sidebar
             reg_app = Registry.CurrentUser.CreateSubKey("SOFTWARE\MireDor\System Help")
         End If
         Dim v3 As String = CStr(reg_app.GetValue("C"))
+        reg_app.Close()
+        reg.Close()
         Dim _v3 As Integer = Convert.ToInt32(v3)
 
         ' A "C" value above 6 starts the panel parked. A missing or unreadable value leaves _v3 at
@@ -78,6 +80,7 @@ Public Class sidebar
 
         End If
         reg_app.Close()
+        reg.Close()
 
     End Sub
 
