@@ -13,7 +13,7 @@ Public Class ActivationDatabaseTests
 
         Assert.Equal(today, Registry.GetValue(Easys, "lic", Nothing))
         Assert.Equal(1, CInt(Sql("SELECT count(*) FROM Activationeasys")))
-        Assert.Equal("Trail|" & today & "|" & page.sysuid.Text, Sql("SELECT activation_status || '|' || trial_date || '|' || sys_id FROM Activationeasys WHERE software_no = '" & page.syskey.Text & "'"))
+        Assert.Equal("Trail|" & today & "|" & page.sysuid.Text, Sql("SELECT activation_status || '|' || trial_date || '|' || sys_id FROM Activationeasys WHERE software_no = @p0", page.syskey.Text))
         Assert.Equal(DBNull.Value, Sql("SELECT retrial FROM Activationeasys"))
 
         page.autoreg()
@@ -27,7 +27,7 @@ Public Class ActivationDatabaseTests
     <InlineData(1, False)>
     Public Sub UpdateQuestionOnlyForHigherNumber(ByVal number As Integer, ByVal asked As Boolean)
         Sql("DELETE FROM updateeasys")
-        Sql("INSERT INTO updateeasys (number) VALUES (" & number & ")")
+        Sql("INSERT INTO updateeasys (number) VALUES (@p0)", CStr(number))
         SetTrialStart(3)
 
         Dim page As STPAGE = StartPage()

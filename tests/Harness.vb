@@ -110,9 +110,13 @@ Public MustInherit Class ProgramTest
         Raise(panel.Controls(control), "OnClick", EventArgs.Empty)
     End Sub
 
-    ' Runs a statement on the activation database through the SQL Server stand-in.
-    Protected Shared Function Sql(ByVal statement As String) As Object
+    ' Runs a statement on the activation database through the SQL Server stand-in, with the values
+    ' as its parameters @p0, @p1, ...
+    Protected Shared Function Sql(ByVal statement As String, ByVal ParamArray values As String()) As Object
         Using conn As New SqlConnection("Data Source=127.0.0.1,1533;User ID=test;Password=test"), command As New SqlCommand(statement, conn)
+            For i As Integer = 0 To values.Length - 1
+                command.Parameters.AddWithValue("@p" & i, values(i))
+            Next
             conn.Open()
             Return command.ExecuteScalar()
         End Using
