@@ -226,7 +226,7 @@ Public Class sidebar
 
     End Sub
 
-    Private Sub trprocess_cheker_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles trleav.Tick
+    Private Sub trleav_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles trleav.Tick
 
         mouseleav()
         trleav.Enabled = False
@@ -249,7 +249,7 @@ Public Class sidebar
 
     End Sub
 
-    Private Sub NotifyIcon1_MouseDoubleClick(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Easyshutdown.MouseDoubleClick
+    Private Sub Easyshutdown_MouseDoubleClick(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Easyshutdown.MouseDoubleClick
 
     End Sub
 
