@@ -28,14 +28,14 @@ Public Class sidebar
         If reg_app Is Nothing Then
             reg_app = Registry.CurrentUser.CreateSubKey("SOFTWARE\MireDor\System Help")
         End If
-        Dim v3 As String = CStr(reg_app.GetValue("C"))
+        Dim count As String = CStr(reg_app.GetValue("C"))
         reg_app.Close()
         reg.Close()
-        Dim _v3 As Integer = Convert.ToInt32(v3)
+        Dim startCount As Integer = Convert.ToInt32(count)
 
-        ' A "C" value above 6 starts the panel parked. A missing or unreadable value leaves _v3 at
-        ' 0, so the panel opens fully shown with trleav armed.
-        If _v3 > 6 Then
+        ' A "C" value above 6 starts the panel parked. A missing or unreadable value leaves
+        ' startCount at 0, so the panel opens fully shown with trleav armed.
+        If startCount > 6 Then
             ' Parked: only 20 px stay on screen, 150 px above the bottom. On a 1920x1080 screen
             ' that gives Left = 1900 and Top = 930.
             Me.Left = wds - 20
@@ -138,12 +138,6 @@ Public Class sidebar
 
         mousemove_bar_display()
 
-        Dim cursorPoint As New Point
-        cursorPoint = Cursor.Position
-
-        Dim str As String = Me.PointToClient(cursorPoint).ToString
-        Dim str2 As String = Me.PointToScreen(cursorPoint).ToString
-
     End Sub
 
     Public Sub mousemove_bar_display()
@@ -151,17 +145,14 @@ Public Class sidebar
         On Error Resume Next
 
         Dim reg_app As RegistryKey = Registry.CurrentUser.OpenSubKey("SOFTWARE\MireDor\System Help", True)
-        Dim v As Object = reg_app.GetValue("W")
-        Dim v2 As Object = reg_app.GetValue("H")
-
-        Dim _W As Integer = Convert.ToInt32(v)
-        Dim _h As Integer = Convert.ToInt32(v2)
+        Dim storedWidth As Integer = Convert.ToInt32(reg_app.GetValue("W"))
+        Dim storedHeight As Integer = Convert.ToInt32(reg_app.GetValue("H"))
 
         reg_app.Close()
 
         ' If the stored W and H cannot be read they stay 0, the rectangle is empty, and the
         ' mouseleav branch always runs.
-        Dim rec As New Rectangle(0, 0, _W, _h)
+        Dim rec As New Rectangle(0, 0, storedWidth, storedHeight)
         If rec.Contains(Cursor.Position) Then
             Me.TopMost = True
             Me.Opacity = 0.94
