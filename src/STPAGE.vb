@@ -80,41 +80,39 @@ Public Class STPAGE
 
     Sub wdhgseting()
         On Error Resume Next
-        Dim k As Integer = Me.Width
-        Dim k2 As Integer = Me.Height
-        Dim x As RegistryKey = Registry.CurrentUser.OpenSubKey("SOFTWARE\MireDor", True)
-        If (x Is Nothing) Then
-            x = Registry.CurrentUser.CreateSubKey("SOFTWARE\MireDor")
+        Dim reg As RegistryKey = Registry.CurrentUser.OpenSubKey("SOFTWARE\MireDor", True)
+        If (reg Is Nothing) Then
+            reg = Registry.CurrentUser.CreateSubKey("SOFTWARE\MireDor")
         End If
-        Dim rk0 As RegistryKey = Registry.CurrentUser.OpenSubKey("SOFTWARE\MireDor\System Help", True)
-        If (rk0 Is Nothing) Then
-            rk0 = Registry.CurrentUser.CreateSubKey("SOFTWARE\MireDor\System Help")
+        Dim reg_app As RegistryKey = Registry.CurrentUser.OpenSubKey("SOFTWARE\MireDor\System Help", True)
+        If (reg_app Is Nothing) Then
+            reg_app = Registry.CurrentUser.CreateSubKey("SOFTWARE\MireDor\System Help")
         End If
-        If IsNothing(rk0.GetValue("H", Nothing)) Then
-            rk0.SetValue("H", hd)
-            rk0.SetValue("W", wds)
-            Me.Location = New Point(wds - k, hd - k2 - 70)
+        If IsNothing(reg_app.GetValue("H", Nothing)) Then
+            reg_app.SetValue("H", hd)
+            reg_app.SetValue("W", wds)
+            Me.Location = New Point(wds - Me.Width, hd - Me.Height - 70)
 
             Me.Opacity = 0
         End If
 
-        If IsNothing(rk0.GetValue("C", Nothing)) Then
-            rk0.SetValue("C", "1")
+        If IsNothing(reg_app.GetValue("C", Nothing)) Then
+            reg_app.SetValue("C", "1")
         Else
             Dim count As String
-            Dim feediotriger As Integer
-            count = CType(rk0.GetValue("C"), String)
-            feediotriger = Convert.ToInt32(count)
-            If feediotriger > 15 Then
+            Dim startCount As Integer
+            count = CType(reg_app.GetValue("C"), String)
+            startCount = Convert.ToInt32(count)
+            If startCount > 15 Then
 
             Else
-                feediotriger += 1
-                rk0.SetValue("C", feediotriger)
+                startCount += 1
+                reg_app.SetValue("C", startCount)
             End If
 
         End If
-        rk0.Close()
-        x.Close()
+        reg_app.Close()
+        reg.Close()
     End Sub
 
     Function countchk()
