@@ -1,4 +1,4 @@
-' The panel's jobs, through sidebar's own handlers as the form wires them.
+' The panel's buttons, tray icon and placement, through sidebar's own handlers as the form wires them.
 Public Class PanelTests
     Inherits ProgramTest
 
